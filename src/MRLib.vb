@@ -10,13 +10,13 @@ Imports Microsoft.WindowsMobile.DirectX.Direct3D
 Module MRLib
 
     ''' <summary>
-    ''' CodeBase names the running assembly file; GetDirectoryName drops the file name, leaving the
-    ''' folder that holds Data and the Score file.
+    ''' CodeBase names the running assembly file as a URI; its local path without the file name is
+    ''' the folder that holds Data and the Score file.
     ''' </summary>
     Public Function GetAPP_Path() As String
 
         GetAPP_Path = Path.GetDirectoryName _
-          (Assembly.GetExecutingAssembly.GetName.CodeBase)
+          (New Uri(Assembly.GetExecutingAssembly.GetName.CodeBase).LocalPath)
 
     End Function
 

@@ -391,7 +391,7 @@ Partial Friend Class PizzaX
 
         End Try
     End Sub
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         GameRender()
 
     End Sub
