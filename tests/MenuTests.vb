@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports System.IO
 
 Public Class MenuTests
@@ -5,9 +6,14 @@ Public Class MenuTests
     Private Shared ReadOnly ScoreFile As String = Path.Combine(MRLib.GetAPP_Path(), "Score")
 
     <Fact>
-    Public Sub Start_SlidesTheMenuButtonsInUnderTheSharewareLine()
+    Public Sub Start_TheTimerSlidesTheMenuButtonsInUnderTheSharewareLine()
         Using p As New Player
             Dim buttons() As MRPizzaX_Main.MRButton = Player.Peek(p, "MRB")
+            p.ResetButtons()
+            Dim clock As Stopwatch = Stopwatch.StartNew()
+            Do While clock.ElapsedMilliseconds < 1500
+                Application.DoEvents()
+            Loop
             For i As Integer = 0 To 3
                 Assert.Equal(95, buttons(i).X)
                 Assert.True(buttons(i).Visible)

@@ -18,6 +18,12 @@ Friend Class Player
         Frames(20)
     End Sub
 
+    ''' <summary>A disposed form's timer would go on rendering in a later test's DoEvents.</summary>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Timer1.Enabled = False
+        MyBase.Dispose(disposing)
+    End Sub
+
     Public Sub Tap(ByVal x As Integer, ByVal y As Integer)
         OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
