@@ -1,10 +1,7 @@
 ' Stand-in for Direct3D Mobile (Microsoft.WindowsMobile.DirectX), which exists only on the phone.
 ' It holds only the members PizzaX calls and draws with System.Drawing: Device keeps a back buffer
 ' that Clear fills, Sprite and Font draw on, and Present copies to the window.
-Imports System.Diagnostics
-Imports System.Drawing
 Imports System.IO
-Imports System.Windows.Forms
 
 Namespace Microsoft.WindowsMobile.DirectX
 
