@@ -19,7 +19,7 @@ Module License
     ''' A key is 14 pad symbols; the last two are a checksum of the first twelve.
     ''' </summary>
     Public Function ck1() As Boolean
-        If STR_License Is Nothing OrElse STR_License.Length <> 14 Then Return False
+        If STR_License.Length <> 14 Then Return False
         Dim sum As Integer = 0
         For i As Integer = 0 To 13
             If Symbols.IndexOf(STR_License(i)) < 0 Then Return False
