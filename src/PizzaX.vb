@@ -359,8 +359,9 @@ Partial Friend Class PizzaX
             If MainScreen < 5 Then
 
                 ' MRB(5) is left out here, because the screens that need it draw it themselves.
+                ' Exit (MRB(4)) shares Return's rectangle, so it is drawn only on screens 0 and 1.
                 For MRT = 0 To 4
-                    If MRB(MRT).visible Then
+                    If MRB(MRT).visible And (MRT < 4 Or MainScreen < 2) Then
 
                         MRsprite.Draw(MRB(MRT).TextureX, Vector3.Empty, New Vector3(MRB(MRT).X, MRB(MRT).y, 0), System.Drawing.Color.White.ToArgb())
                     End If

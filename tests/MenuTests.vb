@@ -30,6 +30,10 @@ Public Class MenuTests
             Assert.Equal({"900", "300", "100"}, From item As ListViewItem In p.LSCORE.Items Select item.Text)
             p.Frames(1)
             Assert.True(p.WhiteIn(New Rectangle(19, 249, 100, 90)))
+            ' Return, not Exit, is shown where the tap below goes back.
+            Dim buttons() As MRPizzaX_Main.MRButton = Player.Peek(p, "MRB")
+            Dim frame As Bitmap = CType(Player.Peek(p, "MRDevice"), Microsoft.WindowsMobile.DirectX.Direct3D.Device).BackBuffer
+            Assert.Equal(buttons(5).TextureX.Picture.GetPixel(75, 25), frame.GetPixel(83, 605))
             p.Tap(20, 600)
             Assert.Equal(0, p.Screen)
         End Using
