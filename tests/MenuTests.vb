@@ -32,8 +32,7 @@ Public Class MenuTests
             Assert.True(p.WhiteIn(New Rectangle(19, 249, 100, 90)))
             ' Return, not Exit, is shown where the tap below goes back.
             Dim buttons() As MRPizzaX_Main.MRButton = Player.Peek(p, "MRB")
-            Dim frame As Bitmap = CType(Player.Peek(p, "MRDevice"), Microsoft.WindowsMobile.DirectX.Direct3D.Device).BackBuffer
-            Assert.Equal(buttons(5).TextureX.Picture.GetPixel(75, 25), frame.GetPixel(83, 605))
+            Assert.Equal(buttons(5).TextureX.Picture.GetPixel(75, 25), p.Frame.GetPixel(83, 605))
             p.Tap(20, 600)
             Assert.Equal(0, p.Screen)
         End Using

@@ -50,12 +50,18 @@ Friend Class Player
         End Get
     End Property
 
+    ''' <summary>The frame shown last.</summary>
+    Public ReadOnly Property Frame As Bitmap
+        Get
+            Return CType(Peek(Me, "MRDevice"), Device).BackBuffer
+        End Get
+    End Property
+
     ''' <summary>Whether any pixel of the frame shown last is white inside the rectangle.</summary>
     Public Function WhiteIn(ByVal area As Rectangle) As Boolean
-        Dim frame As Bitmap = CType(Peek(Me, "MRDevice"), Device).BackBuffer
         For x As Integer = area.Left To area.Right - 1
             For y As Integer = area.Top To area.Bottom - 1
-                If frame.GetPixel(x, y).ToArgb() = Color.White.ToArgb() Then Return True
+                If Frame.GetPixel(x, y).ToArgb() = Color.White.ToArgb() Then Return True
             Next
         Next
         Return False
