@@ -21,10 +21,7 @@ Module MRLib
     End Function
 
     Function Load_Textures(ByVal XDevice As Device, ByVal str1 As String) As Texture
-        Dim p As String
-        p = GetAPP_Path() & "\Data\"
-
-        Return TextureLoader.FromFile(XDevice, p & str1)
+        Return TextureLoader.FromFile(XDevice, GetAPP_Path() & "\Data\" & str1)
     End Function
 
     Function Load_Texture_X(ByVal XDEvice As Device, ByVal str1 As String, ByVal w1 As Integer, ByVal h1 As Integer) As Texture

@@ -57,9 +57,7 @@ Module MRSCores
         Dim canread As Boolean = False
         Dim xx As ListViewItem
         For Each xx In lx.Items
-            Dim tmp As Integer
-            tmp = CInt(xx.Text)
-            If tmp < score1 Then canread = True
+            If CInt(xx.Text) < score1 Then canread = True
         Next
         ' A score qualifies by beating any listed score, or while fewer than ten are listed; with
         ' a lowest of 500, 501 qualifies and 500 does not.
