@@ -43,26 +43,26 @@ Module MRSCores
         If File.Exists(PathSave) = True Then File.Delete(PathSave)
 
 
-        Dim objk As New System.IO.StreamWriter(PathSave)
+        Dim objWriter As New System.IO.StreamWriter(PathSave)
         Dim i As Integer
         For i = 0 To lx.Items.Count - 1
             strw1 = lx.Items(i).SubItems(0).Text + "|" + lx.Items(i).SubItems(1).Text + "|" + lx.Items(i).SubItems(2).Text
-            objk.WriteLine(strw1)
+            objWriter.WriteLine(strw1)
         Next
 
-        objk.Close()
+        objWriter.Close()
 
     End Sub
     Sub ADDCheckScore(ByVal score1 As Integer, ByVal level1 As Integer, ByVal lx As ListView)
-        Dim canread As Boolean = False
+        Dim canadd As Boolean = False
         Dim xx As ListViewItem
         For Each xx In lx.Items
-            If CInt(xx.Text) < score1 Then canread = True
+            If CInt(xx.Text) < score1 Then canadd = True
         Next
         ' A score qualifies by beating any listed score, or while fewer than ten are listed; with
         ' a lowest of 500, 501 qualifies and 500 does not.
-        If lx.Items.Count < 10 Then canread = True
-        If canread = True Then
+        If lx.Items.Count < 10 Then canadd = True
+        If canadd = True Then
             xx = New ListViewItem(score1)
             xx.SubItems.Add(level1)
             xx.SubItems.Add(Date.Now.ToShortDateString)

@@ -397,11 +397,11 @@ Partial Friend Class PizzaX
     End Sub
 
 
-    Protected Overrides Sub OnKeyDown(ByVal keyg As System.Windows.Forms.KeyEventArgs)
+    Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
 
         Check_out_Situation()
         ' move right
-        If keyg.KeyData = Keys.Right Then
+        If e.KeyData = Keys.Right Then
 
             ' AndAlso keeps Get_Grid from being asked for a column past GridMax_X. A new move is
             ' taken only when Tomove is 0 (1 is right, 2 is left). While dropping, the cell below
@@ -422,7 +422,7 @@ Partial Friend Class PizzaX
         End If
 
         ' move left
-        If keyg.KeyData = Keys.Left Then
+        If e.KeyData = Keys.Left Then
 
             ' Same rule as moving right, mirrored, with column 0 as the edge.
             If MRG.Xpiz > 0 AndAlso MRG.Get_Grid(MRG.Xpiz - 1, MRG.Ypiz) = 0 Then
@@ -440,14 +440,14 @@ Partial Friend Class PizzaX
             End If
         End If
 
-        If keyg.KeyData = Keys.Down Then
+        If e.KeyData = Keys.Down Then
 
             If MRG.Ypiz > 0 Then
                 MRG.Fast_Down()
             End If
         End If
 
-        If keyg.KeyData = Keys.F23 Then
+        If e.KeyData = Keys.F23 Then
             ' pause
             MRG.Set_Pause()
         End If
